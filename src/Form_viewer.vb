@@ -485,8 +485,8 @@ Public Class Form_viewer
         g = System.Drawing.Graphics.FromImage(scaled)
         g.DrawImage(original, 0, 0, scaled.Width + 1, scaled.Height + 1)
 
-        ' salva imagem no arquivo
-        scaled.Save(PathPic2Save, System.Drawing.Imaging.ImageFormat.Png)
+        ' salva imagem no arquivo (libgdiplus ignores MONO_IOMAP, so it gets the system's separators)
+        scaled.Save(PathPic2Save.Replace("\"c, IO.Path.DirectorySeparatorChar), System.Drawing.Imaging.ImageFormat.Png)
         ' libera recursos
         g.Dispose()
         original.Dispose()

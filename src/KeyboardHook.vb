@@ -59,13 +59,17 @@ Public Class KeyboardHook
     End Function
 
     ''' <summary>
-    ''' Key messages name Alt and Ctrl without their side; bit 24 of lParam marks the right one.
+    ''' Key messages name Alt and Ctrl without their side, and the Windows keys not at all. Under X,
+    ''' bits 16 to 23 of lParam hold the X keycode: 105 and 108 are the right Ctrl and Alt, 133 and
+    ''' 134 the left and right Windows keys.
     ''' </summary>
     Private Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
         Dim Key As Keys = CType(m.WParam.ToInt32 And &HFFFF, Keys)
-        Dim RightSide As Boolean = (m.LParam.ToInt64 And &H1000000) <> 0
-        If Key = Keys.Menu Then Key = If(RightSide, Keys.RMenu, Keys.LMenu)
-        If Key = Keys.ControlKey Then Key = If(RightSide, Keys.RControlKey, Keys.LControlKey)
+        Dim KeyCode As Long = (m.LParam.ToInt64 >> 16) And &HFF
+        If Key = Keys.Menu Then Key = If(KeyCode = 108, Keys.RMenu, Keys.LMenu)
+        If Key = Keys.ControlKey Then Key = If(KeyCode = 105, Keys.RControlKey, Keys.LControlKey)
+        If KeyCode = 133 Then Key = Keys.LWin
+        If KeyCode = 134 Then Key = Keys.RWin
         RaiseKey(m.Msg, Key)
         Return False
     End Function
