@@ -43,10 +43,11 @@ Module Repeater
             End While
             ' Viewers and servers wait under separate keys, so two of the same side never pair.
             Dim key As String = Encoding.ASCII.GetString(id).TrimEnd(ChrW(0))
+            Dim otherSide As String = If(viewer, "S", "V") & key
             Dim other As TcpClient = Nothing
             SyncLock Waiting
-                If Waiting.TryGetValue(If(viewer, "S", "V") & key, other) Then
-                    Waiting.Remove(If(viewer, "S", "V") & key)
+                If Waiting.TryGetValue(otherSide, other) Then
+                    Waiting.Remove(otherSide)
                 Else
                     Waiting(If(viewer, "V", "S") & key) = client
                 End If

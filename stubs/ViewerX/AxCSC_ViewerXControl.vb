@@ -119,16 +119,14 @@ Namespace Global.AxViewerX
 
         Private Sub Run(session As TcpClient)
             Try
+                session.Connect(If(ProxyType = 3, ProxyIP, HostIP), If(ProxyType = 3, ProxyPort, Port))
+                stream = session.GetStream()
                 If ProxyType = 3 Then
-                    session.Connect(ProxyIP, ProxyPort)
-                    stream = session.GetStream()
                     ReadBytes(12)
                     Dim id(249) As Byte
-                    System.Text.Encoding.ASCII.GetBytes("ID:" & HostIP, 0, Math.Min(HostIP.Length + 3, 250), id, 0)
+                    Dim idText As String = "ID:" & HostIP
+                    System.Text.Encoding.ASCII.GetBytes(idText, 0, Math.Min(idText.Length, 250), id, 0)
                     Send(id)
-                Else
-                    session.Connect(HostIP, Port)
-                    stream = session.GetStream()
                 End If
                 If Not Handshake() Then
                     session.Close()
@@ -387,7 +385,8 @@ Namespace Global.AxViewerX
 
         ' The screen is drawn unscaled from the top left, or fitted and centred keeping its aspect.
         Private Function ScreenArea() As Rectangle
-            If screen Is Nothing OrElse stretch = ViewerX.ScreenStretchMode.DoNotScale Then Return New Rectangle(0, 0, If(screen Is Nothing, 0, screen.Width), If(screen Is Nothing, 0, screen.Height))
+            If screen Is Nothing Then Return Rectangle.Empty
+            If stretch = ViewerX.ScreenStretchMode.DoNotScale Then Return New Rectangle(Point.Empty, screen.Size)
             Dim scale As Double = Math.Min(ClientSize.Width / screen.Width, ClientSize.Height / screen.Height)
             Dim w As Integer = CInt(screen.Width * scale), h As Integer = CInt(screen.Height * scale)
             Return New Rectangle((ClientSize.Width - w) \ 2, (ClientSize.Height - h) \ 2, w, h)

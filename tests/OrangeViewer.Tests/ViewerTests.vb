@@ -65,8 +65,8 @@ Public Class ViewerTests
             Assert.Equal(Drawing.Color.IndianRed, form.label_status_info.ForeColor)
             hook.PreFilterMessage(Message.Create(IntPtr.Zero, WM_KEYDOWN, New IntPtr(Keys.Escape), New IntPtr(&H90001)))
             Dim reached As String = Seen(xev, 1500)
+            Assert.Contains("KeyPress event", reached)
             For Each key As String In {"Tab", "Control_L", "Alt_L", "Delete"}
-                Assert.Contains("KeyPress event", reached)
                 Assert.Contains(key & ")", reached)
             Next
             Assert.DoesNotContain("Escape", reached)
