@@ -508,7 +508,8 @@ Public Class Form_viewer
                 timeDif = CInt((DateTime.Now - Last_Time_Screen).TotalMilliseconds)
 
                 ' Time2DelayRecScreen is in milliseconds. With the 5 ms sleep below, a frame is
-                ' written at most about every 55 ms, roughly 18 per second.
+                ' captured at most about every 55 ms. Each frame carries its time since the start,
+                ' so the 10 frames per second file plays as long as the recording took.
                 If timeDif > Time2DelayRecScreen Then
 
                     Dim image As New Drawing.Bitmap(Size_W, Size_H, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
@@ -517,7 +518,9 @@ Public Class Form_viewer
                     ' is the primary screen size fixed in IniciarRecord.
                     g.CopyFromScreen(0, 0, 0, 0, New Size(image.Width, image.Height))
 
-                    vf.WriteVideoFrame(image)
+                    SyncLock vf
+                        vf.WriteVideoFrame(image, DateTime.Now - InicioRecScreen)
+                    End SyncLock
                     g.Dispose()
                     image.Dispose()
 
@@ -865,7 +868,7 @@ Public Class Form_viewer
     Sub PararGravacao()
         On Error Resume Next
         ' This flag is cleared before FinalizaThread closes vf, so Thread_Rec_Screen stops calling
-        ' WriteVideoFrame on the writer being closed.
+        ' WriteVideoFrame; a frame being written when the flag clears finishes before the close.
         TurnOn_RecScreen = False
         Timer_blink.Enabled = False
         ToolStripButton6.Visible = False
@@ -895,7 +898,9 @@ Public Class Form_viewer
             ' The flag is cleared before Close, so a later FinalizaThread from another exit path
             ' skips both the log entry and the close.
             IniciouRecScreen = False
-            vf.Close()
+            SyncLock vf
+                vf.Close()
+            End SyncLock
         End If
     End Sub
 
@@ -917,8 +922,8 @@ Public Class Form_viewer
             Size_W = Screen.AllScreens(0).Bounds.Width ' Imagem tamanho x
 
             Dim date_rec As DateTime = DateTime.Now
-            ' Hour and minute are joined without zero padding.
-            NomeFileVideo = "V_Ora_" & Environ("USERNAME") & "_" & Environ("COMPUTERNAME") & "_Rem_" & curr_user_login & "_" & curr_pc_name & "_M" & DateAndTime.Month(date_rec) & "_D" & DateAndTime.Day(date_rec) & "_Y" & DateAndTime.Year(date_rec) & "-" & DateAndTime.Hour(date_rec) & DateAndTime.Minute(date_rec) & ".mp4"
+            ' Hour and minute are zero-padded (9:05 gives 0905), so each minute of a day has its own name.
+            NomeFileVideo = "V_Ora_" & Environ("USERNAME") & "_" & Environ("COMPUTERNAME") & "_Rem_" & curr_user_login & "_" & curr_pc_name & "_M" & DateAndTime.Month(date_rec) & "_D" & DateAndTime.Day(date_rec) & "_Y" & DateAndTime.Year(date_rec) & "-" & Format(DateAndTime.Hour(date_rec), "00") & Format(DateAndTime.Minute(date_rec), "00") & ".mp4"
             vf = New VideoFileWriter
             Dim bitRate_PARAM As Integer = 1250000
 
@@ -934,6 +939,7 @@ Public Class Form_viewer
             vf.Open(path_fileExp & NomeFileVideo, Size_W, Size_H, New Rational(10), VideoCodec.MPEG4, bitRate_PARAM)
             ToolStripButton8.Visible = False
             ToolStripButton6.Visible = True
+            InicioRecScreen = DateTime.Now
             TurnOn_RecScreen = True
             Timer_blink.Enabled = True
 
@@ -966,6 +972,7 @@ Public Class Form_viewer
 
     Dim TurnOn_RecScreen As Boolean = False
     Dim IniciouRecScreen As Boolean = False
+    Dim InicioRecScreen As DateTime
     Dim NomeFileVideo As String
     Dim StatusVNC As ViewerX.VncConnectionState
 

@@ -116,16 +116,19 @@ Public Class ViewerTests
     Public Sub RecordingWritesAVideoOfTheScreenAndItsRow()
         Dim form As Form_viewer = OpenViewer(5999, "75")
         Try
+            Dim clock As Stopwatch = Stopwatch.StartNew()
             form.IniciarRecord()
             Assert.True(form.ToolStripButton6.Available And Not form.ToolStripButton8.Available)
-            WaitFor(Function() False, 3000)
+            WaitFor(Function() False, 4000)
             form.PararGravacao()
+            Dim seconds As Double = clock.Elapsed.TotalSeconds
             Assert.True(WaitFor(Function() Rows("75").Any(Function(r) r(0) = "6")))
             Dim video As String = Rows("75").First(Function(r) r(0) = "6")(2).Replace("\", "/")
             Dim probe As Process = Run("ffprobe", "-v error -count_frames -show_entries stream=codec_name,nb_read_frames -of csv=p=0 """ & video & """")
             Dim info() As String = probe.StandardOutput.ReadToEnd().Trim().Split(","c)
             Assert.Equal("mpeg4", info(0))
-            Assert.True(CInt(info(1)) > 5)
+            ' The file is 10 frames per second and plays as long as the recording took.
+            Assert.InRange(CInt(info(1)) / 10, seconds * 0.85, seconds * 1.15)
             Assert.True(form.ToolStripButton8.Available)
         Finally
             Leave(form)
