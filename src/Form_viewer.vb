@@ -844,9 +844,8 @@ Public Class Form_viewer
             myImage = Nothing
 
             SaveFileDialog1.Filter = "Jpeg Files|*.Jpeg"
-            ' The dialog result is not checked, so Save uses whatever FileName holds. An empty
-            ' name throws into the Catch below.
-            SaveFileDialog1.ShowDialog()
+            ' A cancelled dialog saves nothing. An empty name throws into the Catch below.
+            If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
             PictureBox1.Image.Save(SaveFileDialog1.FileName, System.Drawing.Imaging.ImageFormat.Jpeg)
         Catch ex As Exception
             MsgBox("Falhou ao tentar salvar a imagem! Erro: " & ex.Message)

@@ -113,6 +113,31 @@ Public Class ViewerTests
     End Sub
 
     <Fact>
+    Public Sub CaptureSavesTheRemoteScreenAndACancelledDialogSavesNothing()
+        Dim server As Process = StartServer(5976)
+        Dim form As Form_viewer = OpenViewer(5976, "76")
+        Dim picture As String = Path.Combine(Folder, "capture_76.jpeg")
+        File.Delete(picture)
+        Try
+            Assert.True(WaitFor(Function() Connected(form)))
+            form.SaveFileDialog1.FileName = picture
+            Run("sh", "-c ""sleep 3; xdotool key Return""")
+            form.CapturarTelaToolStripMenuItem.PerformClick()
+            Using saved As Drawing.Image = Drawing.Image.FromFile(picture)
+                Assert.Equal(New Drawing.Size(800, 600), saved.Size)
+                Assert.Equal(Drawing.Imaging.ImageFormat.Jpeg.Guid, saved.RawFormat.Guid)
+            End Using
+            Dim earlier As New DateTime(2026, 1, 2)
+            File.SetLastWriteTime(picture, earlier)
+            Run("sh", "-c ""sleep 3; xdotool key Escape""")
+            form.CapturarTelaToolStripMenuItem.PerformClick()
+            Assert.Equal(earlier, File.GetLastWriteTime(picture))
+        Finally
+            Leave(form, server)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RecordingWritesAVideoOfTheScreenAndItsRow()
         Dim form As Form_viewer = OpenViewer(5999, "75")
         Try
