@@ -488,6 +488,7 @@ Public Class Form_viewer
         ' salva imagem no arquivo (libgdiplus ignores MONO_IOMAP, so it gets the system's separators)
         scaled.Save(PathPic2Save.Replace("\"c, IO.Path.DirectorySeparatorChar), System.Drawing.Imaging.ImageFormat.Png)
         ' libera recursos
+        myImage.Dispose()
         g.Dispose()
         original.Dispose()
         scaled.Dispose()

@@ -175,7 +175,7 @@ Module Module_db
         Dim TDNow As Date = Date.Now
         ' Builds yyyy-MM-dd HH:mm:ss text, with month and day zero-padded (month 3, day 7 gives
         ' "-03-07"). Because the columns have fixed widths, text order equals time order.
-        Dim Dform As String = DateAndTime.Year(TDNow) & "-" & Format(DateAndTime.Month(TDNow), "00") & "-" & Format(DateAndTime.Day(TDNow), "00") & " " & Date.Now.ToString("HH:mm:ss")
+        Dim Dform As String = DateAndTime.Year(TDNow) & "-" & Format(DateAndTime.Month(TDNow), "00") & "-" & Format(DateAndTime.Day(TDNow), "00") & " " & TDNow.ToString("HH:mm:ss")
 
         ' With no database file nothing is written, and only the start and end trace lines are
         ' logged.

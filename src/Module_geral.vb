@@ -49,7 +49,7 @@ Module Module_geral
         Dim TimeExe As DateTime
         Dim TimeString As String
         TimeExe = DateTime.Now
-        TimeString = DateAndTime.Day(TimeExe) & "/" & Month(TimeExe) & "/" & Year(TimeExe) & " " & System.DateTime.Now.ToString("HH:mm:ss")
+        TimeString = DateAndTime.Day(TimeExe) & "/" & Month(TimeExe) & "/" & Year(TimeExe) & " " & TimeExe.ToString("HH:mm:ss")
 
         Console.WriteLine(TimeString & " - " & Valor)
         My.Computer.FileSystem.WriteAllText(PathAppHome & "\remote_viewer_err.log", TimeString & " - " & Valor & vbNewLine, True, Encoding.GetEncoding(1252))
@@ -155,7 +155,7 @@ Module Module_geral
         Dim TimeExe As DateTime
         Dim TimeString As String
         TimeExe = DateTime.Now
-        TimeString = DateAndTime.Day(TimeExe) & "/" & Month(TimeExe) & "/" & Year(TimeExe) & " " & System.DateTime.Now.ToString("HH:mm:ss")
+        TimeString = DateAndTime.Day(TimeExe) & "/" & Month(TimeExe) & "/" & Year(TimeExe) & " " & TimeExe.ToString("HH:mm:ss")
 
         Console.WriteLine(TimeString & " - " & Valor)
         My.Computer.FileSystem.WriteAllText(Application.StartupPath & "\remote_viewer.log", TimeString & " - " & Valor & vbNewLine, True, Encoding.GetEncoding(1252))
