@@ -328,12 +328,12 @@ Public Class Form_viewer
             tmp_cmdline = tmp_cmdline_user
         End If
 
-        ' The parameter is Base64-decoded first and then passed to CrpEnptData. The result must be
+        ' The parameter is Base64-decoded first and then passed to EncryptData. The result must be
         ' 14 fields joined by "||", indices 0 to 13. A missing field raises on its index, is
         ' skipped, and leaves that field Nothing.
         tmp_cmdline = DecodeString64(tmp_cmdline)
 
-        tmp_cmdline = CrpEnptData(tmp_cmdline)
+        tmp_cmdline = EncryptData(tmp_cmdline)
         Dim LogArg() As String = Split(tmp_cmdline, "||")
         ' Index 2 is the password. Only the copy used for logging is masked; SplitArg below is
         ' split again from the unmasked text.

@@ -63,7 +63,7 @@ Module Module_geral
 
     End Sub
 
-    Function CrpEnptData(strText)
+    Function EncryptData(strText)
         Dim strLogin
         Dim strChave As String
         Dim i1
@@ -99,7 +99,7 @@ Module Module_geral
 
             strLogin = Mid(strLogin, 1025)
         Loop
-        CrpEnptData = Cript
+        EncryptData = Cript
     End Function
 
     Public Function GetHash(ByVal s As String) As String

@@ -52,7 +52,7 @@ Public Module Remote
     End Function
 
     Public Function LaunchArgument(fields As String) As String
-        Return EncodeString64(CrpEnptData(fields))
+        Return EncodeString64(EncryptData(fields))
     End Function
 
     ''' <summary>The viewer as its users start it: the exe under mono with one argument.</summary>

@@ -16,7 +16,7 @@ Public Class SessionTests
     <Fact>
     Public Sub LaunchArgumentGivesBackTheFourteenFields()
         Dim sent As String = Fields("1", 5901, "42", "s3cret", "1234")
-        Dim read() As String = Split(CrpEnptData(DecodeString64(LaunchArgument(sent))), "||")
+        Dim read() As String = Split(EncryptData(DecodeString64(LaunchArgument(sent))), "||")
         Assert.Equal(14, read.Length)
         Assert.Equal(Split(sent, "||"), read)
     End Sub
