@@ -24,6 +24,13 @@ Public Module Remote
         Return p
     End Function
 
+    ''' <summary>Kills the processes that a test started and that are still running.</summary>
+    Public Sub Finish(ParamArray processes() As Process)
+        For Each p As Process In processes
+            If Not p.HasExited Then p.Kill()
+        Next
+    End Sub
+
     Public Function StartServer(port As Integer, Optional extra As String = "") As Process
         If Screen Is Nothing Then
             Screen = Run("Xvfb", RemoteDisplay & " -screen 0 800x600x24")

@@ -7,12 +7,6 @@ Public Class SessionTests
         Return mode & "||127.0.0.1||" & password & "||" & port & "||0||" & repeaterId & "||maria||PC-" & remoteId & "||0||" & remoteId & "||7||11||3||1"
     End Function
 
-    Private Shared Sub Finish(ParamArray processes() As Process)
-        For Each p As Process In processes
-            If Not p.HasExited Then p.Kill()
-        Next
-    End Sub
-
     <Fact>
     Public Sub LaunchArgumentGivesBackTheFourteenFields()
         Dim sent As String = Fields("1", 5901, "42", "s3cret", "1234")

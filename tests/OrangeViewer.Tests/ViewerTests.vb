@@ -12,9 +12,7 @@ Public Class ViewerTests
         form.Timer_update.Enabled = False
         form.Viewx0.Disconnect()
         form.Dispose()
-        For Each p As Process In processes
-            If Not p.HasExited Then p.Kill()
-        Next
+        Finish(processes)
     End Sub
 
     <Fact>
